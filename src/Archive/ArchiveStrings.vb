@@ -23,7 +23,7 @@ Public Module ArchiveStrings
   <Support.Marker()> _
   Public Sub WriteString(ByVal stream As Common.BinaryStream, ByVal value As String)
     Dim bytes() As Byte = Windows1252Encoding.GetBytes(value)
-    Dim paddedLength As Integer = (bytes.Length + 3) \ 4 * 4
+    Dim paddedLength As Integer = ((bytes.Length + 3) \ 4) * 4
     stream.WriteByte(CByte(paddedLength))
     stream.WriteBytes(bytes)
     For index As Integer = bytes.Length To paddedLength - 1

@@ -57,7 +57,7 @@ Public Module PathHelpers
   End Function
 
   Public Function ReplaceExtension(ByVal path As String, ByVal extension As String) As String
-    Return System.IO.Path.ChangeExtension(path, extension)
+    Return System.IO.Path.ChangeExtension(path, If(extension = "", Nothing, extension))
   End Function
 
   ''' <summary>
