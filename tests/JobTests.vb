@@ -5,13 +5,8 @@ Imports Xunit
 ''' Each job as a user starts it: file and folder names handed to ArchiveTool.Main.
 ''' </summary>
 Public Class JobTests
-  Implements IDisposable
-  Private ReadOnly Folder As String = NewFolder()
+  Inherits FolderTest
   Private ReadOnly Game As String = Path.Combine(Folder, "game")
-
-  Public Sub Dispose() Implements IDisposable.Dispose
-    Directory.Delete(Folder, True)
-  End Sub
 
   Private Sub Run(ByVal ParamArray names As String())
     Archive.ArchiveTool.Main(names)

@@ -8,12 +8,6 @@ Friend Module TestArchive
   Friend ReadOnly Texture As Byte() = System.Text.Encoding.ASCII.GetBytes("DDS |texels")
   Friend Const PlainData As String = "plain"
 
-  Friend Function NewFolder() As String
-    Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Directory.CreateDirectory(folder)
-    Return folder
-  End Function
-
   ''' <summary>
   ''' Writes folder/game.p3d and returns its path. The texts are "Hello" and "Good", LF, "bye".
   ''' </summary>
@@ -50,3 +44,15 @@ Friend Module TestArchive
     Return parts.SelectMany(Function(part) part).ToArray()
   End Function
 End Module
+
+''' <summary>
+''' A test class with a temporary folder of its own, deleted after each test.
+''' </summary>
+Public MustInherit Class FolderTest
+  Implements IDisposable
+  Protected ReadOnly Folder As String = Directory.CreateTempSubdirectory().FullName
+
+  Public Overridable Sub Dispose() Implements IDisposable.Dispose
+    Directory.Delete(Folder, True)
+  End Sub
+End Class
