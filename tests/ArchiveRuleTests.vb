@@ -14,13 +14,13 @@ Public Class ArchiveRuleTests
 
   Private Function Open(ByVal ParamArray parts As Byte()()) As Common.BinaryStream
     Dim name As String = Path.Combine(Folder, Path.GetRandomFileName())
-    File.WriteAllBytes(name, parts.SelectMany(Function(part) part).ToArray())
+    File.WriteAllBytes(name, Concat(parts))
     Return New Common.BinaryStream(name, FileMode.Open, FileAccess.ReadWrite)
   End Function
 
   <Fact>
   Public Sub P3dFileRefusesAnotherMagic()
-    Using stream As Common.BinaryStream = Open(Ascii("P3X" & ChrW(&HFF)), BitConverter.GetBytes(12), BitConverter.GetBytes(12))
+    Using stream As Common.BinaryStream = Open(Latin1Bytes("P3X" & ChrW(&HFF)), BitConverter.GetBytes(12), BitConverter.GetBytes(12))
       Assert.Throws(Of InvalidDataException)(Function() New Archive.P3dFile(Streams.InputEntry.Create(stream)))
     End Using
   End Sub
@@ -29,7 +29,7 @@ Public Class ArchiveRuleTests
   <InlineData(11)>
   <InlineData(17)>
   Public Sub ArchiveNodeRefusesASizeBelowTheHeaderOrPastTheEnd(ByVal size As Integer)
-    Using stream As Common.BinaryStream = Open(BitConverter.GetBytes(1), BitConverter.GetBytes(size), BitConverter.GetBytes(size), Ascii("data"))
+    Using stream As Common.BinaryStream = Open(BitConverter.GetBytes(1), BitConverter.GetBytes(size), BitConverter.GetBytes(size), Latin1Bytes("data"))
       Assert.Throws(Of InvalidDataException)(Function() New Archive.ArchiveNode(Sequences.NodeEntry.Create(stream)))
     End Using
   End Sub

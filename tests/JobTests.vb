@@ -47,9 +47,9 @@ Public Class JobTests
   <Fact>
   Public Sub TextureInRestoresTheLengthPrefix()
     Directory.CreateDirectory(Game)
-    File.WriteAllBytes(InGame("0-00019002.dds"), Ascii("DDS |new"))
+    File.WriteAllBytes(InGame("0-00019002.dds"), Latin1Bytes("DDS |new"))
     Run(InGame("0-00019002.dds"))
-    Assert.Equal(BitConverter.GetBytes(8).Concat(Ascii("DDS |new")), File.ReadAllBytes(InGame("0-00019002.bin")))
+    Assert.Equal(BitConverter.GetBytes(8).Concat(Latin1Bytes("DDS |new")), File.ReadAllBytes(InGame("0-00019002.bin")))
   End Sub
 
   <Fact>

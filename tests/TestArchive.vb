@@ -5,7 +5,7 @@ Imports System.IO
 ''' its text blob, and one plain node.
 ''' </summary>
 Friend Module TestArchive
-  Friend ReadOnly Texture As Byte() = System.Text.Encoding.ASCII.GetBytes("DDS |texels")
+  Friend ReadOnly Texture As Byte() = Latin1Bytes("DDS |texels")
   Friend Const PlainData As String = "plain"
 
   ''' <summary>
@@ -13,14 +13,14 @@ Friend Module TestArchive
   ''' </summary>
   Friend Function WriteArchive(ByVal folder As String) As String
     Dim table As Byte() = Concat(Text("Strings"), Int(7), Int(2), Text("HELLO"), Text("BYE"), Int(0), Int(5), Int(6), Int(14))
-    Dim blob As Byte() = Concat(Text("Text"), Int(3), Int(13), Ascii("HelloGood" & vbLf & "bye"))
-    Dim children As Byte() = Concat(Node(&H19002, Concat(Int(Texture.Length), Texture)), Node(&H18202, table, Node(&H18201, blob)), Node(&H12345, Ascii(PlainData)))
+    Dim blob As Byte() = Concat(Text("Text"), Int(3), Int(13), Latin1Bytes("HelloGood" & vbLf & "bye"))
+    Dim children As Byte() = Concat(Node(&H19002, Concat(Int(Texture.Length), Texture)), Node(&H18202, table, Node(&H18201, blob)), Node(&H12345, Latin1Bytes(PlainData)))
     Dim archive As String = Path.Combine(folder, "game.p3d")
-    File.WriteAllBytes(archive, Node(BitConverter.ToInt32(Ascii("P3D" & ChrW(&HFF)), 0), Ascii("root"), children))
+    File.WriteAllBytes(archive, Node(BitConverter.ToInt32(Latin1Bytes("P3D" & ChrW(&HFF)), 0), Latin1Bytes("root"), children))
     Return archive
   End Function
 
-  Friend Function Ascii(ByVal value As String) As Byte()
+  Friend Function Latin1Bytes(ByVal value As String) As Byte()
     Return System.Text.Encoding.Latin1.GetBytes(value)
   End Function
 
@@ -32,7 +32,8 @@ Friend Module TestArchive
   ''' A length byte, then the text padded with zeros to a multiple of 4.
   ''' </summary>
   Private Function Text(ByVal value As String) As Byte()
-    Return Concat(New Byte() {CByte(((value.Length + 3) \ 4) * 4)}, Ascii(value.PadRight(((value.Length + 3) \ 4) * 4, ChrW(0))))
+    Dim padded As Integer = ((value.Length + 3) \ 4) * 4
+    Return Concat(New Byte() {CByte(padded)}, Latin1Bytes(value.PadRight(padded, ChrW(0))))
   End Function
 
   Private Function Node(ByVal id As Integer, ByVal data As Byte(), Optional ByVal children As Byte() = Nothing) As Byte()
@@ -40,7 +41,7 @@ Friend Module TestArchive
     Return Concat(Int(id), Int(12 + data.Length), Int(12 + data.Length + children.Length), data, children)
   End Function
 
-  Private Function Concat(ByVal ParamArray parts As Byte()()) As Byte()
+  Friend Function Concat(ByVal ParamArray parts As Byte()()) As Byte()
     Return parts.SelectMany(Function(part) part).ToArray()
   End Function
 End Module
