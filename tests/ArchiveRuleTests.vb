@@ -20,7 +20,7 @@ Public Class ArchiveRuleTests
 
   <Fact>
   Public Sub P3dFileRefusesAnotherMagic()
-    Using stream As Common.BinaryStream = Open(Latin1Bytes("P3X" & ChrW(&HFF)), BitConverter.GetBytes(12), BitConverter.GetBytes(12))
+    Using stream As Common.BinaryStream = Open(Latin1Bytes("P3X" & ChrW(&HFF)), Int(12), Int(12))
       Assert.Throws(Of InvalidDataException)(Function() New Archive.P3dFile(Streams.InputEntry.Create(stream)))
     End Using
   End Sub
@@ -29,14 +29,14 @@ Public Class ArchiveRuleTests
   <InlineData(11)>
   <InlineData(17)>
   Public Sub ArchiveNodeRefusesASizeBelowTheHeaderOrPastTheEnd(ByVal size As Integer)
-    Using stream As Common.BinaryStream = Open(BitConverter.GetBytes(1), BitConverter.GetBytes(size), BitConverter.GetBytes(size), Latin1Bytes("data"))
+    Using stream As Common.BinaryStream = Open(Int(1), Int(size), Int(size), Latin1Bytes("data"))
       Assert.Throws(Of InvalidDataException)(Function() New Archive.ArchiveNode(Sequences.NodeEntry.Create(stream)))
     End Using
   End Sub
 
   <Fact>
   Public Sub ResourceTableRefusesAKeyCountPastTheEnd()
-    Using table As Common.BinaryStream = Open({0}, BitConverter.GetBytes(1), BitConverter.GetBytes(9), {0, 0, 0, 0}), blob As Common.BinaryStream = Open({0}, New Byte(7) {})
+    Using table As Common.BinaryStream = Open({0}, Int(1), Int(9), {0, 0, 0, 0}), blob As Common.BinaryStream = Open({0}, New Byte(7) {})
       Assert.Throws(Of InvalidDataException)(Function() New Archive.ResourceTable(Streams.InputEntry.Create(table), Streams.InputEntry.Create(blob)))
     End Using
   End Sub

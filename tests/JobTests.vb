@@ -49,7 +49,7 @@ Public Class JobTests
     Directory.CreateDirectory(Game)
     File.WriteAllBytes(InGame("0-00019002.dds"), Latin1Bytes("DDS |new"))
     Run(InGame("0-00019002.dds"))
-    Assert.Equal(BitConverter.GetBytes(8).Concat(Latin1Bytes("DDS |new")), File.ReadAllBytes(InGame("0-00019002.bin")))
+    Assert.Equal(Int(8).Concat(Latin1Bytes("DDS |new")), File.ReadAllBytes(InGame("0-00019002.bin")))
   End Sub
 
   <Fact>

@@ -24,7 +24,7 @@ Friend Module TestArchive
     Return System.Text.Encoding.Latin1.GetBytes(value)
   End Function
 
-  Private Function Int(ByVal value As Integer) As Byte()
+  Friend Function Int(ByVal value As Integer) As Byte()
     Return BitConverter.GetBytes(value)
   End Function
 
