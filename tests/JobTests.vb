@@ -21,7 +21,7 @@ Public Class JobTests
     Run(WriteArchive(Folder))
     Assert.Equal(Texture, File.ReadAllBytes(InGame("0-00019002.bin")).Skip(4))
     Assert.Equal(PlainData, File.ReadAllText(InGame("2-00012345.bin")))
-    Assert.EndsWith("HelloGood" & vbLf & "bye", File.ReadAllText(InGame("1-00018202/0-00018201.bin")))
+    Assert.EndsWith("C:\newGood" & vbLf & "bye", File.ReadAllText(InGame("1-00018202/0-00018201.bin")))
     Assert.Equal({"0-00019002.bin", "1-00018202.bin", "2-00012345.bin"}, Directory.GetFiles(Game).Select(AddressOf Path.GetFileName).Order())
   End Sub
 
@@ -56,12 +56,15 @@ Public Class JobTests
   Public Sub TextExportWritesOneEntryALine()
     Run(WriteArchive(Folder), InGame("1-00018202.bin"))
     Assert.Equal({"HELLO", "BYE"}, File.ReadAllLines(InGame("1-00018202.idx")))
-    Assert.Equal({"Hello", "Good\nbye"}, File.ReadAllLines(InGame("1-00018202.txt")))
+    Assert.Equal({"C:\\new", "Good\nbye"}, File.ReadAllLines(InGame("1-00018202.txt")))
   End Sub
 
   <Fact>
   Public Sub TextImportRewritesTheTableAndItsBlob()
     Run(WriteArchive(Folder), InGame("1-00018202.bin"))
+    Dim unpacked As Byte() = File.ReadAllBytes(Game & ".p3d")
+    Run(InGame("1-00018202.txt"), Game)
+    Assert.Equal(unpacked, File.ReadAllBytes(Game & ".p3d"))
     File.WriteAllLines(InGame("1-00018202.txt"), {"Hi\nthere", "Ciao"})
     Run(InGame("1-00018202.txt"), Game)
     Directory.Delete(Game, True)

@@ -9,11 +9,11 @@ Friend Module TestArchive
   Friend Const PlainData As String = "plain"
 
   ''' <summary>
-  ''' Writes folder/game.p3d and returns its path. The texts are "Hello" and "Good", LF, "bye".
+  ''' Writes folder/game.p3d and returns its path. The texts are "C:\new" and "Good", LF, "bye".
   ''' </summary>
   Friend Function WriteArchive(ByVal folder As String) As String
-    Dim table As Byte() = Concat(Text("Strings"), Int(7), Int(2), Text("HELLO"), Text("BYE"), Int(0), Int(5), Int(6), Int(14))
-    Dim blob As Byte() = Concat(Text("Text"), Int(3), Int(13), Latin1Bytes("HelloGood" & vbLf & "bye"))
+    Dim table As Byte() = Concat(Text("Strings"), Int(7), Int(2), Text("HELLO"), Text("BYE"), Int(0), Int(6), Int(6), Int(8))
+    Dim blob As Byte() = Concat(Text("Text"), Int(3), Int(14), Latin1Bytes("C:\newGood" & vbLf & "bye"))
     Dim children As Byte() = Concat(Node(&H19002, Concat(Int(Texture.Length), Texture)), Node(&H18202, table, Node(&H18201, blob)), Node(&H12345, Latin1Bytes(PlainData)))
     Dim archive As String = Path.Combine(folder, "game.p3d")
     File.WriteAllBytes(archive, Node(BitConverter.ToInt32(Latin1Bytes("P3D" & ChrW(&HFF)), 0), Latin1Bytes("root"), children))

@@ -47,7 +47,7 @@ Public Class ResourceTable
       Sizes(I) = BinData(I).Length
     Next
     Dim Offsets() As Integer = ArrayDeltas.FromDeltas(0, Sizes), DupOffsets(ArraySize - 1) As Integer
-    For I As Integer = 0 To ArraySize - 1 : DupOffsets(I) = Offsets(I) + Sizes(I) + 1 : Next
+    For I As Integer = 0 To ArraySize - 1 : DupOffsets(I) = Sizes(I) : Next
     ' The header total is the sum of the text byte lengths, which the reader takes as the end of
     ' the last text.
     DupDataWriter.WriteInt32(Helpers.Sums.Sum(Sizes))

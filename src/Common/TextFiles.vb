@@ -16,14 +16,15 @@ End Module
 
 ''' <summary>
 ''' One entry a line: a break inside an entry is written as the two characters \n and read back as
-''' NewLine, so that entries keep their line numbers.
+''' NewLine, so that entries keep their line numbers. A backslash is written as \\, so that a \n
+''' already in the text comes back unchanged.
 ''' </summary>
 Public Module TextFiles
   Public Sub WriteLines(ByVal path As String, ByVal encoding As System.Text.Encoding, ByVal lines() As String)
-    System.IO.File.WriteAllLines(path, Array.ConvertAll(lines, Function(line) line.Replace(TextChars.NewLine, "\n")), encoding)
+    System.IO.File.WriteAllLines(path, Array.ConvertAll(lines, Function(line) line.Replace("\", "\\").Replace(TextChars.NewLine, "\n")), encoding)
   End Sub
   Public Function ReadLines(ByVal path As String, ByVal encoding As System.Text.Encoding) As String()
-    Return Array.ConvertAll(System.IO.File.ReadAllLines(path, encoding), Function(line) line.Replace("\n", TextChars.NewLine))
+    Return Array.ConvertAll(System.IO.File.ReadAllLines(path, encoding), Function(line) System.Text.RegularExpressions.Regex.Replace(line, "\\(.)", Function(escape) If(escape.Groups(1).Value = "n", TextChars.NewLine, escape.Groups(1).Value)))
   End Function
 End Module
 
