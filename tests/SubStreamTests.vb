@@ -23,10 +23,16 @@ Public Class SubStreamTests
   Public Sub ReadsAndWritesWithinTheWindow()
     Assert.Equal({CByte(4), CByte(5), CByte(6)}, Window.ReadBytes(3))
     Assert.Equal(3L, Window.Position)
+    Window.Seek(-1, SeekOrigin.End)
+    Assert.Equal(CByte(7), Window.ReadByte())
     Window.Position = 1
     Window.WriteBytes({50, 60})
     Window.Dispose()
     Assert.Equal({CByte(0), CByte(1), CByte(2), CByte(3), CByte(4), CByte(50), CByte(60), CByte(7), CByte(8), CByte(9)}, File.ReadAllBytes(Name))
+    Using source As New Common.BinaryStream(Name, FileMode.Open, FileAccess.Read)
+      Call New Streams.SubStream(source, 4, 4, True).Dispose()
+      Assert.Equal(10L, source.Length)
+    End Using
   End Sub
 
   <Fact>

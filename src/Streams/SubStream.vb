@@ -61,7 +61,7 @@ Public Class SubStream
         Select Case seekOrigin
             Case System.IO.SeekOrigin.Begin : Position = offset
             Case System.IO.SeekOrigin.Current : Position = Position + offset
-            Case System.IO.SeekOrigin.End : Position = Length - offset
+            Case System.IO.SeekOrigin.End : Position = Length + offset
         End Select
         Return Position
     End Function
