@@ -62,9 +62,9 @@ Public Class JobTests
   <Fact>
   Public Sub TextImportRewritesTheTableAndItsBlob()
     Run(WriteArchive(Folder), InGame("1-00018202.bin"))
-    Dim unpacked As Byte() = File.ReadAllBytes(Game & ".p3d")
+    Dim original As Byte() = File.ReadAllBytes(Game & ".p3d")
     Run(InGame("1-00018202.txt"), Game)
-    Assert.Equal(unpacked, File.ReadAllBytes(Game & ".p3d"))
+    Assert.Equal(original, File.ReadAllBytes(Game & ".p3d"))
     File.WriteAllLines(InGame("1-00018202.txt"), {"Hi\nthere", "Ciao"})
     Run(InGame("1-00018202.txt"), Game)
     Directory.Delete(Game, True)
