@@ -1,9 +1,9 @@
 Namespace Archive
-<Support.Marker()> _
+<Extension()> _
 Public Module ArchiveStrings
   Friend Windows1252Encoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
 
-  <Support.Marker()> _
+  <Extension()> _
   Public Function ReadString(ByVal stream As Common.BinaryStream) As String
     Dim bytes As List(Of Byte)
     Dim count As Byte = stream.ReadByte()
@@ -20,7 +20,7 @@ Public Module ArchiveStrings
     Return New String(Windows1252Encoding.GetChars(bytes.ToArray()))
   End Function
 
-  <Support.Marker()> _
+  <Extension()> _
   Public Sub WriteString(ByVal stream As Common.BinaryStream, ByVal value As String)
     Dim bytes() As Byte = Windows1252Encoding.GetBytes(value)
     Dim paddedLength As Integer = ((bytes.Length + 3) \ 4) * 4

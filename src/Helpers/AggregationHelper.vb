@@ -1,7 +1,7 @@
 Namespace Helpers
-<Support.Marker()> _
+<Extension()> _
 Public Module Sums
-  <Support.Marker()> _
+  <Extension()> _
   Public Function Sum(ByVal source As IEnumerable(Of Integer)) As Integer
     If source Is Nothing Then Throw ArgumentHelper.CreateArgumentNull("source")
     Dim total As Integer = 0

@@ -1,17 +1,17 @@
 Namespace Support
-<Marker()> _
+<Extension()> _
 Public Module BitOps
   ''' <summary>
   ''' Counts of 8 or more give 0, where the language would mask the count to 3 bits. Negative counts
   ''' shift the other way.
   ''' </summary>
-  <Marker()> _
+  <Extension()> _
   Public Function ShiftLeftByte(ByVal value As Byte, ByVal count As Integer) As Byte
     If count >= 8 Then Return 0
     If count < 0 Then Return ShiftRightByte(value, -count)
     Return value << count
   End Function
-  <Marker()> _
+  <Extension()> _
   Public Function ShiftRightByte(ByVal value As Byte, ByVal count As Integer) As Byte
     If count >= 8 Then Return 0
     If count < 0 Then Return ShiftLeftByte(value, -count)
@@ -20,7 +20,7 @@ Public Module BitOps
   ''' <summary>
   ''' Same rule for 32-bit values: a count of 32 or more clears the value.
   ''' </summary>
-  <Marker()> _
+  <Extension()> _
   Public Function ShiftLeftInt(ByVal value As Integer, ByVal count As Integer) As Integer
     If count >= 32 Then Return 0
     If count < 0 Then Return ShiftRightInt(value, -count)
@@ -29,7 +29,7 @@ Public Module BitOps
   ''' <summary>
   ''' Arithmetic shift: counts of 32 or more fill with the sign bit, giving 0 or -1.
   ''' </summary>
-  <Marker()> _
+  <Extension()> _
   Public Function ShiftRightInt(ByVal value As Integer, ByVal count As Integer) As Integer
     If count >= 32 Then Return If((value And &H80000000) = 0, 0, -1)
     If count < 0 Then Return ShiftLeftInt(value, -count)
@@ -39,7 +39,7 @@ Public Module BitOps
   ''' Returns bits high down to low of value, moved to bit 0. Example: ExtractBits(&amp;HB4, 5, 2) =
   ''' (&amp;HB4 &gt;&gt; 2) And &amp;HF = &amp;HD.
   ''' </summary>
-  <Marker()> _
+  <Extension()> _
   Public Function ExtractBits(ByVal value As Byte, ByVal high As Integer, ByVal low As Integer) As Byte
     Dim width As Integer = high - low + 1
     Dim mask As Byte
