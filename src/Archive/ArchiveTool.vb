@@ -11,7 +11,7 @@ Public Module ArchiveTool
     Dim DataReader, DstDataWriter, SrcDataReader, SrcDataWriter As BinaryStream
     Dim DataDirectory As String
     Dim ArchiveFile As P3dFile
-    Dim ContainerEntry As ArchiveNode
+    Dim RootNode As ArchiveNode
     Dim ExportTable, ImportTable As ResourceTable
     ' ArchiveStrings reads Windows-1252, which .NET serves only through this provider.
     System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
@@ -23,10 +23,10 @@ Public Module ArchiveTool
               ArchiveFile = New P3dFile(InputEntry.Create(DataReader))
               DataDirectory = ReplaceExtension(Item, "")
               If Not System.IO.Directory.Exists(DataDirectory) Then System.IO.Directory.CreateDirectory(DataDirectory)
-              ContainerEntry = ArchiveFile.Root
+              RootNode = ArchiveFile.Root
               ' Only the root's children are written out. The root's own data stays in the
               ' archive.
-              For I As Integer = 0 To ContainerEntry.Children.Count - 1 : ExtractNode(ContainerEntry.Children(I), DataDirectory, I) : Next
+              For I As Integer = 0 To RootNode.Children.Count - 1 : ExtractNode(RootNode.Children(I), DataDirectory, I) : Next
           Finally
               If DataReader IsNot Nothing Then DataReader.Dispose()
           End Try
@@ -38,8 +38,8 @@ Public Module ArchiveTool
               ArchiveFile = New P3dFile(InputEntry.Create(DstDataWriter))
               DataDirectory = ReplaceExtension(Item, "")
               If Not System.IO.Directory.Exists(DataDirectory) Then System.IO.Directory.CreateDirectory(DataDirectory)
-              ContainerEntry = ArchiveFile.Root
-              For I As Integer = 0 To ContainerEntry.Children.Count - 1 : ImportNode(ContainerEntry.Children(I), DataDirectory, I) : Next
+              RootNode = ArchiveFile.Root
+              For I As Integer = 0 To RootNode.Children.Count - 1 : ImportNode(RootNode.Children(I), DataDirectory, I) : Next
               ' Truncation comes only after the tree is fully read and updated, since the same
               ' file is both source and target.
               DstDataWriter.Position = 0 : DstDataWriter.SetLength(0)
@@ -125,32 +125,32 @@ Public Module ArchiveTool
   ''' any.
   ''' </summary>
   Public Sub ExtractNode(ByVal Node As ArchiveNode, ByVal ParentDirectory As String, ByVal Index As Integer)
-    Dim ScratchDirectory As String
+    Dim ChildDirectory As String
     ' The index prefix keeps siblings with the same Id apart and records their order.
     Dim ContentName As String = Index.ToString() + "-" + Node.Id.ToString("X8")
     Using EntryWriter As BinaryStream = New BinaryStream(CombinePath(ParentDirectory, ContentName + ".bin"), System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite)
       EntryWriter.WriteBytes(Node.Data)
     End Using
-    ScratchDirectory = CombinePath(ParentDirectory, ContentName)
+    ChildDirectory = CombinePath(ParentDirectory, ContentName)
     If Node.Children.Count = 0 Then Exit Sub
-    If Not System.IO.Directory.Exists(ScratchDirectory) Then System.IO.Directory.CreateDirectory(ScratchDirectory)
-    For I As Integer = 0 To Node.Children.Count - 1 : ExtractNode(Node.Children.Item(I), ScratchDirectory, I) : Next
+    If Not System.IO.Directory.Exists(ChildDirectory) Then System.IO.Directory.CreateDirectory(ChildDirectory)
+    For I As Integer = 0 To Node.Children.Count - 1 : ExtractNode(Node.Children.Item(I), ChildDirectory, I) : Next
   End Sub
   ''' <summary>
   ''' Reverse of ExtractNode, using the same names. A missing .bin leaves that node and its whole
   ''' subtree unchanged. Files cannot add or remove nodes.
   ''' </summary>
   Public Sub ImportNode(ByVal Node As ArchiveNode, ByVal ParentDirectory As String, ByVal Index As Integer)
-    Dim ScratchDirectory, ScratchPath As String
+    Dim ChildDirectory, DataPath As String
     Dim ContentName As String = Index.ToString() + "-" + Node.Id.ToString("X8")
-    ScratchPath = CombinePath(ParentDirectory, ContentName + ".bin")
-    If Not System.IO.File.Exists(ScratchPath) Then Exit Sub
-    Using EntryReader As BinaryStream = New BinaryStream(ScratchPath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+    DataPath = CombinePath(ParentDirectory, ContentName + ".bin")
+    If Not System.IO.File.Exists(DataPath) Then Exit Sub
+    Using EntryReader As BinaryStream = New BinaryStream(DataPath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
       Node.Data = EntryReader.ReadBytes(CInt(EntryReader.Length))
     End Using
-    ScratchDirectory = CombinePath(ParentDirectory, ContentName)
+    ChildDirectory = CombinePath(ParentDirectory, ContentName)
     If Node.Children.Count = 0 Then Exit Sub
-    For I As Integer = 0 To Node.Children.Count - 1 : ImportNode(Node.Children.Item(I), ScratchDirectory, I) : Next
+    For I As Integer = 0 To Node.Children.Count - 1 : ImportNode(Node.Children.Item(I), ChildDirectory, I) : Next
   End Sub
 End Module
 End Namespace
