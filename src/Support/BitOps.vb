@@ -46,9 +46,9 @@ Public Module BitOps
     Select Case width
       Case Is <= 0 : mask = 0
       Case Is >= 8 : mask = &HFF
-      Case Else : mask = CByte(ShiftLeftByte(CByte(1), width) - 1)
+      Case Else : mask = CByte(ShiftLeftByte(1, width) - 1)
     End Select
-    Return CByte(ShiftRightByte(value, low) And mask)
+    Return ShiftRightByte(value, low) And mask
   End Function
   ''' <summary>
   ''' Concatenates the extracted fields with field1 highest, each taking high - low + 1 bits.
