@@ -7,11 +7,6 @@ Imports Xunit
 Public Class ArchiveRuleTests
   Inherits FolderTest
 
-  Public Sub New()
-    ' Main registers the code pages that ArchiveStrings needs.
-    Archive.ArchiveTool.Main(New String() {})
-  End Sub
-
   Private Function Open(ByVal ParamArray parts As Byte()()) As Common.BinaryStream
     Dim name As String = Path.Combine(Folder, Path.GetRandomFileName())
     File.WriteAllBytes(name, Concat(parts))

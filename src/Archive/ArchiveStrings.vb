@@ -1,7 +1,8 @@
 Namespace Archive
 <Extension()> _
 Public Module ArchiveStrings
-  Friend Windows1252Encoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
+  ' .NET serves Windows-1252 only through the code-pages provider.
+  Friend Windows1252Encoding As System.Text.Encoding = System.Text.CodePagesEncodingProvider.Instance.GetEncoding(1252)
 
   <Extension()> _
   Public Function ReadString(ByVal stream As Common.BinaryStream) As String

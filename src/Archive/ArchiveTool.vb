@@ -13,8 +13,6 @@ Public Module ArchiveTool
     Dim ArchiveFile As P3dFile
     Dim RootNode As ArchiveNode
     Dim ExportTable, ImportTable As ResourceTable
-    ' ArchiveStrings reads Windows-1252, which .NET serves only through this provider.
-    System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
     For Each Item As String In Args
       FileName = GetFileName(Item)
       If MatchesPattern(FileName, "*.p3d") Then
